@@ -23,7 +23,7 @@ namespace ScanNet
 
 		public string ModuleVersion
 		{
-			get { return "ScanNet stand-in module on " + Port; }
+			get { return "Stand-in " + Port; }
 		}
 
 		public string ControlVersion
