@@ -111,6 +111,7 @@ namespace ScanAppDemo
 			this.toolBar1.Buttons.Add(this.btnOk);
 			this.toolBar1.Buttons.Add(this.btnCancel);
 			this.toolBar1.ImageList = this.imgToolbar;
+			this.toolBar1.Dock = System.Windows.Forms.DockStyle.Bottom;
 			this.toolBar1.ButtonClick += new System.Windows.Forms.ToolBarButtonClickEventHandler(this.toolBar1_ButtonClick);
 			// 
 			// btnOk
@@ -279,15 +280,15 @@ namespace ScanAppDemo
 							// in place instead of adding a duplicate.
 							bModified = true;
 
-							// Assumes each item's first child is quantity and the next is
-							// description, each with a text node; an empty element has no
-							// FirstChild, which throws and is shown as a message.
+							// Each item's first child is quantity and the next is description; a
+							// description saved empty loads back with no text node, so its
+							// InnerText is used.
 							XmlNode node = item.FirstChild;
 							//-- quantity
 							numericUpDownQuant.Text	= node.FirstChild.Value;
 							//-- description
 							node = node.NextSibling;
-							descriptionTextBox.Text = node.FirstChild.Value;
+							descriptionTextBox.Text = node.InnerText;
 							break;
 						}
 					}
@@ -344,7 +345,7 @@ namespace ScanAppDemo
 							node.FirstChild.Value = numericUpDownQuant.Text;
 							//-- description
 							node = node.NextSibling;
-							node.FirstChild.Value = descriptionTextBox.Text;
+							node.InnerText = descriptionTextBox.Text;
 							break;
 						}
 					}
@@ -362,8 +363,6 @@ namespace ScanAppDemo
 				
 					//-- description
 					XmlElement desc = xmlDoc.CreateElement("description");
-					// Creating a text node even for an empty description gives each element a
-					// FirstChild for a later load and edit.
 					XmlText text = xmlDoc.CreateTextNode(descriptionTextBox.Text);
 					desc.AppendChild(text);
 					item.AppendChild(desc);
