@@ -25,6 +25,7 @@ namespace ScanAppDemo
 		private System.Windows.Forms.TabPage tabSetup;
 		private System.Windows.Forms.Panel panel1;
 		private System.Windows.Forms.PictureBox pictureBox1;
+		private System.Windows.Forms.ContextMenu contextMenuConnect;
 		private System.Windows.Forms.ImageList imgConnectedList;
 		private System.Windows.Forms.Panel panel2;
 		private System.Windows.Forms.Label label2;
@@ -90,6 +91,7 @@ namespace ScanAppDemo
 			this.tabScanning = new System.Windows.Forms.TabPage();
 			this.panel1 = new System.Windows.Forms.Panel();
 			this.pictureBox1 = new System.Windows.Forms.PictureBox();
+			this.contextMenuConnect = new System.Windows.Forms.ContextMenu();
 			this.tabSetup = new System.Windows.Forms.TabPage();
 			this.buttonAddSystem = new System.Windows.Forms.Button();
 			this.label5 = new System.Windows.Forms.Label();
@@ -165,9 +167,14 @@ namespace ScanAppDemo
 			// 
 			// pictureBox1
 			// 
+			this.pictureBox1.ContextMenu = this.contextMenuConnect;
 			this.pictureBox1.Location = new System.Drawing.Point(200, 0);
 			this.pictureBox1.Size = new System.Drawing.Size(32, 32);
 			this.pictureBox1.SizeMode = System.Windows.Forms.PictureBoxSizeMode.CenterImage;
+			// 
+			// contextMenuConnect
+			// 
+			this.contextMenuConnect.Popup += new System.EventHandler(this.contextMenuConnect_Popup);
 			// 
 			// tabSetup
 			// 
