@@ -125,8 +125,9 @@ Public Class Form1
         ' Clicked on "submit" button, go to quantity form
         If textBarcodeBox.Text.Length = 0 Then
             MessageBox.Show("No barcode is entered or scanned.")
+        Else
+            gotoQuantity()
         End If
-        gotoQuantity()
 
     End Sub
 

@@ -86,6 +86,7 @@ Partial Class QuantityForm
         '
         Me.ToolBar1.Buttons.Add(Me.btnOk)
         Me.ToolBar1.Buttons.Add(Me.btnCancel)
+        Me.ToolBar1.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.ToolBar1.ImageList = Me.imgToolbar
         '
         'imgToolbar

@@ -92,12 +92,13 @@ Public Class QuantityForm
                     ' later duplicates are never read or updated.
                     If (element.GetAttribute("barcode").CompareTo(barcodeTextBox.Text) = 0) Then
                         bModified = True
-                        ' This relies on each item holding quantity first and description second,
-                        ' each with a text child, which is the layout btnOK_Click writes.
+                        ' Each item holds quantity first and description second, the layout
+                        ' btnOK_Click writes. A description saved empty loads back with no text
+                        ' child, so its InnerText is used.
                         Dim node As XmlNode = element.FirstChild
                         numericUpDownQuant.Text = node.FirstChild.Value
                         node = node.NextSibling
-                        descriptionTextBox.Text = node.FirstChild.Value
+                        descriptionTextBox.Text = node.InnerText
                         Exit For
                     End If
                 Next
@@ -136,7 +137,7 @@ Public Class QuantityForm
                         Dim node As XmlNode = element.FirstChild
                         node.FirstChild.Value = numericUpDownQuant.Text
                         node = node.NextSibling
-                        node.FirstChild.Value = descriptionTextBox.Text
+                        node.InnerText = descriptionTextBox.Text
                         Exit For
                     End If
                 Next
