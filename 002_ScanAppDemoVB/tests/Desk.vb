@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Reflection
-Imports ScanAppDemoVB
 Imports Xunit
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>

@@ -1,7 +1,6 @@
 Imports System.ComponentModel
 Imports System.IO
 Imports Microsoft.WindowsCE.Forms
-Imports ScanAppDemoVB
 Imports ScanNet
 Imports Xunit
 
