@@ -383,6 +383,7 @@ namespace ScanAppDemo
 				QuantityForm quantityForm = new QuantityForm();
 				quantityForm.barcodeTextBox.Text = textBarcodeBox.Text;
 				quantityForm.ShowDialog();
+				quantityForm.Dispose();
 				// Runs after the modal dialog closes, whether it was confirmed or cancelled, so
 				// the next scan starts from an empty box.
 				textBarcodeBox.Text = "";

@@ -249,6 +249,7 @@ Public Class Form1
             ' ShowDialog blocks until the quantity form closes, and only then is the barcode box
             ' cleared for the next scan.
             newForm.ShowDialog()
+            newForm.Dispose()
             textBarcodeBox.Text = ""
         Catch ex As Exception
             MessageBox.Show(ex.Message)
