@@ -91,9 +91,9 @@ namespace ScanAppDemo
 			0,
 			0,
 			0});
-			this.numericUpDownQuant.LostFocus += new System.EventHandler(this.numericUpDown1_LostFocus);
-			this.numericUpDownQuant.Validating += new System.ComponentModel.CancelEventHandler(this.numericUpDown1_Validating);
-			this.numericUpDownQuant.GotFocus += new System.EventHandler(this.numericUpDown1_GotFocus);
+			this.numericUpDownQuant.LostFocus += new System.EventHandler(this.numericUpDownQuant_LostFocus);
+			this.numericUpDownQuant.Validating += new System.ComponentModel.CancelEventHandler(this.numericUpDownQuant_Validating);
+			this.numericUpDownQuant.GotFocus += new System.EventHandler(this.numericUpDownQuant_GotFocus);
 			// 
 			// label1
 			// 
@@ -198,7 +198,7 @@ namespace ScanAppDemo
 		//**************************
 		// EventHandler: numericUpDown's GotFocus
 		//**************************
-		private void numericUpDown1_GotFocus(object sender, System.EventArgs e)
+		private void numericUpDownQuant_GotFocus(object sender, System.EventArgs e)
 		{
 			try
 			{
@@ -213,7 +213,7 @@ namespace ScanAppDemo
 		//**************************
 		// EventHandler: numericUpDown's LostFocus
 		//**************************
-		private void numericUpDown1_LostFocus(object sender, System.EventArgs e)
+		private void numericUpDownQuant_LostFocus(object sender, System.EventArgs e)
 		{
 
 			try
@@ -226,7 +226,7 @@ namespace ScanAppDemo
 			}
 		}
 
-		private void numericUpDown1_Validating(object sender, System.ComponentModel.CancelEventArgs e)
+		private void numericUpDownQuant_Validating(object sender, System.ComponentModel.CancelEventArgs e)
 		{
 			try
 			{
