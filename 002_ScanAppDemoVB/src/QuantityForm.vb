@@ -57,12 +57,12 @@ Public Class QuantityForm
 
     Private Sub numericUpDownQuant_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles numericUpDownQuant.Validating
         Try
-            Dim nQunatity As Int32 = Convert.ToInt32(numericUpDownQuant.Text)
+            Dim nQuantity As Int32 = Convert.ToInt32(numericUpDownQuant.Text)
             ' The 0..1000 range matches the control's designer Maximum of 1000. Out-of-range
             ' values are clamped to the nearer bound.
-            If (nQunatity > 1000 Or nQunatity < 0) Then
+            If (nQuantity > 1000 Or nQuantity < 0) Then
                 MessageBox.Show("Quantity needs to be between 0..1000", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
-                If (nQunatity > 1000) Then
+                If (nQuantity > 1000) Then
                     numericUpDownQuant.Text = "1000"
                 Else
                     numericUpDownQuant.Text = "0"
