@@ -57,8 +57,6 @@ Public Class Form1
         ' This handle the barcode notification event in separate handle.
         ' i.e. separate thread
         qData.Enqueue(newBarcode)
-        Dim invk As invkSetBarcodeTextNow
-        invk = New invkSetBarcodeTextNow(AddressOf SetBarcodeTextNow)
         ' Setting sender.Text directly here would update the barcode textbox at a later time.
         sender.Invoke(New System.EventHandler(AddressOf SetBarcodeTextNow))
         ' The thread does not guarentee the attached weak text box is to be updated.
@@ -67,7 +65,6 @@ Public Class Form1
         'a chance to enter into the message queue of the system.
     End Sub
 
-    Public Delegate Sub invkSetBarcodeTextNow(ByVal sender As Object, ByVal e As System.EventArgs)
     ''' <summary>
     ''' Each call takes only one barcode from the queue. If the queue is already empty, it does
     ''' nothing.
